@@ -1,0 +1,99 @@
+Imports AgateLib.InputLib
+''' <summary>
+''' The jobs that MainForm starts: the display, the welcome screen, play, the adventure and the
+''' editor.
+''' </summary>
+Public Class MainFormTests
+    <Fact>
+    Public Sub StartOpensTheGameWindowWithSpritesAndBlocks()
+        Game.Start()
+        Assert.False(GameWindow.IsClosed)
+        Assert.Equal(18, SpriteList.Count)
+        Assert.Equal(16, Map.BrickShapes.Count)
+    End Sub
+
+    <Fact>
+    Public Sub WelcomeScreenReturnsEndOnEscAndOneOnKeyOne()
+        Game.Start()
+        Keyboard.Keys(KeyCode.Escape) = True
+        Assert.Equal("End", RenderWelcomeScreen())
+        Assert.True(GameWindow.IsClosed)
+
+        Game.Start()
+        Keyboard.Keys(KeyCode.D1) = True
+        Assert.Equal("1", RenderWelcomeScreen())
+    End Sub
+
+    ''' <summary>
+    ''' Jobs 3 and 10: the hero walks right into an Action, whose text ends play; the camera
+    ''' follows him.
+    ''' </summary>
+    <Fact>
+    Public Sub PlayReturnsTheTextOfTheActionTheHeroWalksInto()
+        Game.Start()
+        Game.NewMap(40, 6)
+        Game.Add(New Action, 14).ActionType = "next map"
+        Keyboard.Keys(KeyCode.Right) = True
+        Assert.Equal("next map", RenderingSub())
+        Assert.True(UserCharacter.MapX > 6 * 16 + 8 + 100)
+        Assert.Equal(CInt(UserCharacter.MapX), EyeX)
+    End Sub
+
+    ''' <summary>
+    ''' Four maps, told apart by their widths, in the order the adventure lists them: Actions on
+    ''' the first, second and fourth, and on the third an enemy penned in with the hero.
+    ''' </summary>
+    <Fact>
+    Public Sub AdventureGoesOnAfterAnActionAndStopsOnDead()
+        Game.Start()
+        Dim Folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "adventure" & Environment.TickCount)
+        IO.Directory.CreateDirectory(Folder)
+        For Each Name In {"a.map", "b.map", "c.map", "d.map", "notes.txt"}
+            IO.File.WriteAllText(IO.Path.Combine(Folder, Name), "")
+        Next
+        Dim Maps As New List(Of String)
+        For Each F In IO.Directory.GetFiles(Folder)
+            If F.EndsWith(".map") Then Maps.Add(F)
+        Next
+        For I = 0 To 3
+            Game.NewMap(30 + I, 8)
+            If I = 2 Then
+                Game.Wall(7, 6)
+                Game.Wall(10, 6)
+                Game.Add(New PresistantEnemy, 8)
+            Else
+                Game.Add(New Action, 8).ActionType = "on"
+            End If
+            Map.SaveMap(Maps(I), UserCharacter, EnemyList, BoxList)
+        Next
+
+        Dim Form As New MainForm
+        Form.PlayAdventure(Folder)
+        Assert.Equal(32, Map.GameMap.GetLength(0))
+        Assert.Equal(0, UserCharacter.CurrentHP)
+    End Sub
+
+    ''' <summary>
+    ''' Job 13 with keys that open no dialog: 2 paints a brick at the cursor, then Right moves it
+    ''' one block and R places a stupid enemy there; closing the window ends the editor.
+    ''' </summary>
+    <Fact>
+    Public Sub EditorPaintsTheTileAndPlacesTheEnemyUntilItsWindowCloses()
+        Game.Start()
+        Map.CreateEmptyMap(40, 20)
+        Keyboard.Keys(KeyCode.D2) = True
+        Game.After(300, Sub()
+                            Keyboard.Keys(KeyCode.D2) = False
+                            Keyboard.Keys(KeyCode.Right) = True
+                            Keyboard.Keys(KeyCode.R) = True
+                            Game.After(300, AddressOf Game.CloseWindows)
+                        End Sub)
+        RenderingMapSub()
+        Assert.Equal(Map.MapBlockType.BrickBlock, Map.GameMap(2, 2))
+        Dim Enemy As BaseCreature = Assert.Single(EnemyList)
+        Assert.IsType(Of StupidEnemy)(Enemy)
+        Assert.Equal(56.0F, Enemy.MapX)
+        Assert.Equal(48.0F, Enemy.MapY)
+        Assert.False(UserCharacter.IsRendered)
+    End Sub
+End Class
