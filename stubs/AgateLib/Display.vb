@@ -87,9 +87,14 @@ Namespace DisplayLib
             Canvas = Drawing.Graphics.FromImage(Current.Buffer)
         End Sub
 
+        ''' <summary>
+        ''' Shows the frame. An active window that has lost the keyboard, as Mono leaves it when a
+        ''' dialog closes, takes it back.
+        ''' </summary>
         Public Shared Sub EndFrame()
             Canvas.Dispose()
             If Not Current.IsClosed Then Current.Window.Refresh()
+            If Windows.Forms.Form.ActiveForm Is Current.Window AndAlso Not Current.Window.Focused Then Current.Window.Focus()
         End Sub
 
         Public Shared Sub Clear(ByVal A As Integer, ByVal R As Integer, ByVal G As Integer, ByVal B As Integer)
@@ -202,6 +207,7 @@ Namespace DisplayLib
     End Class
 
     Public Class FontSurface
+        Private Shared ReadOnly Measure As Drawing.Graphics = Drawing.Graphics.FromImage(New Drawing.Bitmap(1, 1))
         Private ReadOnly Font As Drawing.Font
         Public Color As Geometry.Color = Geometry.Color.White
 
@@ -216,11 +222,11 @@ Namespace DisplayLib
         End Sub
 
         Public Function StringDisplayWidth(ByVal Text As String) As Integer
-            Return Windows.Forms.TextRenderer.MeasureText(Text, Font).Width
+            Return CInt(Math.Ceiling(Measure.MeasureString(Text, Font).Width))
         End Function
 
         Public Function StringDisplayHeight(ByVal Text As String) As Integer
-            Return Windows.Forms.TextRenderer.MeasureText(Text, Font).Height
+            Return CInt(Math.Ceiling(Measure.MeasureString(Text, Font).Height))
         End Function
     End Class
 End Namespace
