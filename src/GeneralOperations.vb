@@ -48,8 +48,8 @@ Public Module GeneralOperations
 
 
     ''' <summary>
-    ''' Returns only "End" (Escape) or "1" (key 1). The outer Do rebuilds the demo after each played
-    ''' map.
+    ''' Returns "End" (Escape) or "1" (key 1), or Nothing once the game window is closed. The outer
+    ''' Do rebuilds the demo after each played map until then.
     ''' </summary>
     Public Function RenderWelcomeScreen() As String
         Do
@@ -330,7 +330,7 @@ Public Module GeneralOperations
                 End If
 
             End While
-        Loop
+        Loop Until GameWindow.IsClosed
 
     End Function
     Public Function LoadAllSprites() As Boolean
@@ -930,7 +930,7 @@ Public Module GeneralOperations
             Txt.DrawText(500, 36, "K: Bouncing Bomb")
             Txt.DrawText(500, 48, "C: Glove")
             Txt.DrawText(500, 60, "X: On-Off button")
-            Txt.DrawText(500, 72, "W: Gate")
+            Txt.DrawText(500, 72, "6: Gate")
             Txt.DrawText(500, 84, "V: Space Ship")
 
             ' Tile keys do not clear their flags, so holding one keeps repainting the tile under
@@ -1343,8 +1343,8 @@ Public Module GeneralOperations
             End If
 
             ' The name entered here is what an On-Off button's text has to match.
-            If (Keyboard.Keys(KeyCode.W) = True) Then
-                Keyboard.Keys(KeyCode.W) = False
+            If (Keyboard.Keys(KeyCode.D6) = True) Then
+                Keyboard.Keys(KeyCode.D6) = False
                 KeyPressed = True
 
                 Dim S As New TextReadWindow

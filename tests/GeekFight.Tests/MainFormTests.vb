@@ -12,8 +12,11 @@ Public Class MainFormTests
         Assert.Equal(16, Map.BrickShapes.Count)
     End Sub
 
+    ''' <summary>
+    ''' Jobs 2 and 12: what MainForm acts on, with Nothing once the window is closed.
+    ''' </summary>
     <Fact>
-    Public Sub WelcomeScreenReturnsEndOnEscAndOneOnKeyOne()
+    Public Sub WelcomeScreenReturnsEndOnEscOneOnKeyOneAndNothingWhenClosed()
         Game.Start()
         Keyboard.Keys(KeyCode.Escape) = True
         Assert.Equal("End", RenderWelcomeScreen())
@@ -22,6 +25,10 @@ Public Class MainFormTests
         Game.Start()
         Keyboard.Keys(KeyCode.D1) = True
         Assert.Equal("1", RenderWelcomeScreen())
+
+        Game.Start()
+        Game.After(300, AddressOf Game.CloseWindows)
+        Assert.Null(RenderWelcomeScreen())
     End Sub
 
     ''' <summary>
