@@ -82,19 +82,27 @@ Namespace DisplayLib
         ''' </summary>
         Friend Shared Current As DisplayWindow
         Friend Shared Canvas As Drawing.Graphics
+        Private Shared AskedForKeyboard As Boolean
+        Private Shared ReadOnly FrameClock As Stopwatch = Stopwatch.StartNew()
 
         Public Shared Sub BeginFrame()
             Canvas = Drawing.Graphics.FromImage(Current.Buffer)
         End Sub
 
         ''' <summary>
-        ''' Shows the frame. An active window that has lost the keyboard, as Mono leaves it when a
-        ''' dialog closes, takes it back.
+        ''' Shows the frame, at most 60 frames a second as a display's refresh paces them. An active
+        ''' window that has lost the keyboard, as Mono leaves it when a dialog closes, asks for it
+        ''' back once.
         ''' </summary>
         Public Shared Sub EndFrame()
             Canvas.Dispose()
             If Not Current.IsClosed Then Current.Window.Refresh()
-            If Windows.Forms.Form.ActiveForm Is Current.Window AndAlso Not Current.Window.Focused Then Current.Window.Focus()
+            Dim Wait As Long = 16 - FrameClock.ElapsedMilliseconds
+            If Wait > 0 Then Threading.Thread.Sleep(CInt(Wait))
+            FrameClock.Restart()
+            Dim Lost As Boolean = Windows.Forms.Form.ActiveForm Is Current.Window AndAlso Not Current.Window.Focused
+            If Lost AndAlso Not AskedForKeyboard Then Current.Window.Focus()
+            AskedForKeyboard = Lost
         End Sub
 
         Public Shared Sub Clear(ByVal A As Integer, ByVal R As Integer, ByVal G As Integer, ByVal B As Integer)
