@@ -63,13 +63,13 @@ Public Class MainFormTests
             If F.EndsWith(".map") Then Maps.Add(F)
         Next
         For I = 0 To 3
-            Game.NewMap(30 + I, 8)
+            Game.NewMap(30 + I, 9)
             If I = 2 Then
                 Game.Wall(7, 6)
-                Game.Wall(10, 6)
-                Game.Add(New PresistantEnemy, 8)
+                Game.Wall(11, 6)
+                Game.Add(New PresistantEnemy, 9)
             Else
-                Game.Add(New Action, 8).ActionType = "on"
+                Game.Add(New Action, 9).ActionType = "on"
             End If
             Map.SaveMap(Maps(I), UserCharacter, EnemyList, BoxList)
         Next
