@@ -68,6 +68,14 @@ Module Game
     End Sub
 
     ''' <summary>
+    ''' Plays the map until Esc, pressed Milliseconds from now, or until play ends sooner.
+    ''' </summary>
+    Public Function PlayFor(ByVal Milliseconds As Integer) As String
+        After(Milliseconds, Sub() Keyboard.Keys(KeyCode.Escape) = True)
+        Return RenderingSub()
+    End Function
+
+    ''' <summary>
     ''' Closes every open window, as a user closes the game window.
     ''' </summary>
     Public Sub CloseWindows()
