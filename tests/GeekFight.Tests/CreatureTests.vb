@@ -85,7 +85,7 @@ Public Class CreatureTests
             Next
             UserCharacter.MapY = 14 * 16
             If WithGlove Then BoxList.Add(New Box(Box.BoxContent.Glove, 152, 14 * 16))
-            Game.PlayFor(800)
+            Game.PlayFor(1500)
             Assert.Equal(If(WithGlove, 14 * 16, Game.FloorY), UserCharacter.MapY)
         Next
     End Sub

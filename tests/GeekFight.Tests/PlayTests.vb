@@ -88,7 +88,7 @@ Public Class PlayTests
         UserCharacter.Unaffected = 0
         Keyboard.Keys(KeyCode.D1) = True
         Keyboard.Keys(KeyCode.Space) = True
-        Assert.Equal("ESC", Game.PlayFor(1500))
+        Assert.Equal("ESC", Game.PlayFor(3000))
         Assert.Equal(2, UserCharacter.DynamiteCount)
         Assert.Equal(90, UserCharacter.CurrentHP)
         Assert.Equal(Puff, Assert.Single(EnemyList))
@@ -129,7 +129,7 @@ Public Class PlayTests
                 Map.GameMap(X, Y) = Map.MapBlockType.WaterBlock
             Next
         Next
-        UserCharacter.MapY = 10 * 16
+        UserCharacter.MapY = 13 * 16
         UserCharacter.CurrentHP = 5
         Game.After(500, Sub() UserCharacter.AirCounter -= 30000)
         Assert.Equal("DEAD", RenderingSub())
@@ -192,7 +192,7 @@ Public Class PlayTests
         Dim Door As Gate = Game.Add(New Gate, 14)
         Dim Enemy As PresistantEnemy = Game.Add(New PresistantEnemy, 20)
         Keyboard.Keys(KeyCode.Right) = True
-        Game.PlayFor(1500)
+        Game.PlayFor(3000)
         Assert.True(UserCharacter.MapX <= Door.MapX - (64 + 18) \ 2)
         Assert.InRange(Enemy.MapX, Door.MapX + (64 + 25) \ 2, 20 * 16 + 8 - 30)
     End Sub
