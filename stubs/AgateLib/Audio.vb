@@ -7,7 +7,7 @@ Namespace AudioLib
         Private Playing As Boolean
 
         Public Sub New(ByVal FileName As String)
-            If Not IO.File.Exists(FileName.Replace("\"c, IO.Path.DirectorySeparatorChar)) Then
+            If Not IO.File.Exists(DisplayLib.Display.LocalPath(FileName)) Then
                 Throw New IO.FileNotFoundException("No such sound file", FileName)
             End If
         End Sub

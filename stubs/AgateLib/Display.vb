@@ -132,10 +132,14 @@ Namespace DisplayLib
         End Sub
 
         ''' <summary>
-        ''' The game names its files with backslashes; this opens them where "/" separates folders.
+        ''' The game names its files with backslashes; this names them where "/" separates folders.
         ''' </summary>
+        Friend Shared Function LocalPath(ByVal FileName As String) As String
+            Return FileName.Replace("\"c, IO.Path.DirectorySeparatorChar)
+        End Function
+
         Friend Shared Function LoadImage(ByVal FileName As String) As Drawing.Bitmap
-            Return New Drawing.Bitmap(FileName.Replace("\"c, IO.Path.DirectorySeparatorChar))
+            Return New Drawing.Bitmap(LocalPath(FileName))
         End Function
 
         ''' <summary>
