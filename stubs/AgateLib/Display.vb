@@ -90,9 +90,9 @@ Namespace DisplayLib
         End Sub
 
         ''' <summary>
-        ''' Shows the frame, at most 60 frames a second as a display's refresh paces them. An active
-        ''' window that has lost the keyboard, as Mono leaves it when a dialog closes, asks for it
-        ''' back once.
+        ''' Shows the frame, at most 60 frames a second as a display's refresh paces them. A window
+        ''' that has lost the keyboard while it or no form is active, as Mono leaves it when a dialog
+        ''' closes, asks for it back once.
         ''' </summary>
         Public Shared Sub EndFrame()
             Canvas.Dispose()
@@ -100,7 +100,7 @@ Namespace DisplayLib
             Dim Wait As Long = 16 - FrameClock.ElapsedMilliseconds
             If Wait > 0 Then Threading.Thread.Sleep(CInt(Wait))
             FrameClock.Restart()
-            Dim Lost As Boolean = Windows.Forms.Form.ActiveForm Is Current.Window AndAlso Not Current.Window.Focused
+            Dim Lost As Boolean = (Windows.Forms.Form.ActiveForm Is Current.Window OrElse Windows.Forms.Form.ActiveForm Is Nothing) AndAlso Not Current.Window.Focused
             If Lost AndAlso Not AskedForKeyboard Then Current.Window.Focus()
             AskedForKeyboard = Lost
         End Sub
