@@ -251,20 +251,21 @@ irupcija:
 
 
     ''' <summary>
-    ''' Treats ObjX/ObjY and MapX/MapY as box centres. The comparisons are inclusive, so boxes that
-    ''' only touch at an edge count as colliding. CInt rounds halves to even.
+    ''' Treats ObjX/ObjY and MapX/MapY as the centre bottom (feet) of their boxes, as every caller
+    ''' passes them. The comparisons are inclusive, so boxes that only touch at an edge count as
+    ''' colliding. CInt rounds halves to even.
     ''' </summary>
     Public Function DoesObjectCollideWithCreature(ByVal ObjX As Single, ByVal ObjY As Single, ByVal ObjWidth As Integer, ByVal ObjHeight As Integer) As Boolean
 
         Dim ObjLeftX As Integer = CInt((ObjX - ObjWidth / 2))
         Dim ObjRightX As Integer = CInt((ObjX + ObjWidth / 2))
-        Dim ObjTopY As Integer = CInt((ObjY - ObjHeight / 2))
-        Dim ObjBottomY As Integer = CInt((ObjY + ObjHeight / 2))
+        Dim ObjTopY As Integer = CInt((ObjY - ObjHeight))
+        Dim ObjBottomY As Integer = CInt((ObjY))
 
         Dim LeftX As Integer = CInt((MapX - Me.CreatureWidth / 2))
         Dim RigthX As Integer = CInt((MapX + Me.CreatureWidth / 2))
-        Dim TopY As Integer = CInt((MapY - Me.CreatureHeight / 2))
-        Dim BottomY As Integer = CInt((MapY + Me.CreatureHeight / 2))
+        Dim TopY As Integer = CInt((MapY - Me.CreatureHeight))
+        Dim BottomY As Integer = CInt((MapY))
         If (ObjLeftX >= LeftX And ObjLeftX <= RigthX) OrElse (ObjRightX >= LeftX And ObjRightX <= RigthX) OrElse _
             (ObjLeftX >= LeftX And ObjRightX <= RigthX) OrElse (LeftX >= ObjLeftX And RigthX <= ObjRightX) Then
             If (ObjTopY >= TopY And ObjTopY <= BottomY) OrElse (ObjBottomY >= TopY And ObjBottomY <= BottomY) OrElse _

@@ -69,6 +69,10 @@ Public Class CreatureTests
         Assert.True(Body.DoesObjectCollideWithCreature(100, 84, 16, 16))
         Assert.False(Body.DoesObjectCollideWithCreature(100, 83, 16, 16))
         Assert.True(Body.DoesObjectCollideWithCreature(100, 100, 64, 64))
+        ' MapY is the feet, so the body spans 84 to 100: a flat object at its chest touches it,
+        ' one just below its feet does not.
+        Assert.True(Body.DoesObjectCollideWithCreature(100, 88, 16, 2))
+        Assert.False(Body.DoesObjectCollideWithCreature(100, 106, 16, 2))
     End Sub
 
     ''' <summary>
