@@ -525,10 +525,10 @@ RightWaterFallsSuccess:
     ''' </summary>
     Public Sub SaveMap(ByVal FileName As String, ByVal MainChar As BaseCreature, ByVal EnemyList As List(Of BaseCreature), ByVal BoxList As List(Of Box))
         Try
-            Dim MapFile As System.IO.FileStream = System.IO.File.Create(FileName)
+            Using MapFile As System.IO.FileStream = System.IO.File.Create(FileName)
             ' Width 300 is written as 44, 1. Sizes and coordinates must be 0 to 65535 and counts 0
             ' to 255, because converting a larger or negative value to Byte throws
-            ' OverflowException, and the empty Catch below gives no sign of it.
+            ' OverflowException; Using closes the file and the Catch below shows the error.
             MapFile.WriteByte(GameMap.GetLength(0) Mod 256)
             MapFile.WriteByte(GameMap.GetLength(0) \ 256)
             MapFile.WriteByte(GameMap.GetLength(1) Mod 256)
@@ -603,8 +603,9 @@ RightWaterFallsSuccess:
                 MapFile.WriteByte(ABox.MapY \ 256)
             Next
             MapFile.Close()
+            End Using
         Catch ex As Exception
-
+            MsgBox(ex.Message)
         End Try
     End Sub
     Public Sub LoadMap(ByVal FileName As String, ByRef UserCharacter As BaseCreature, ByRef EnemyList As List(Of BaseCreature), ByRef BoxList As List(Of Box))
@@ -621,7 +622,7 @@ RightWaterFallsSuccess:
                 BoxList = New List(Of Box)
             End If
             UserCharacter.IsRendered = True
-            Dim MapFile As System.IO.FileStream = System.IO.File.Open(FileName, IO.FileMode.Open)
+            Using MapFile As System.IO.FileStream = System.IO.File.Open(FileName, IO.FileMode.Open)
             Dim MapWidth As Integer = MapFile.ReadByte + MapFile.ReadByte * 256
             Dim MapHeight As Integer = MapFile.ReadByte + MapFile.ReadByte * 256
             ' The blocks go into a new array and replace GameMap only after every record is read.
@@ -751,6 +752,7 @@ RightWaterFallsSuccess:
             Else
                 MapMusic = Nothing
             End If
+            End Using
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try

@@ -68,6 +68,28 @@ Module Game
     End Sub
 
     ''' <summary>
+    ''' Runs each step in turn, 300 ms apart, the first 300 ms from now, while a game loop or a
+    ''' dialog lets the window's events in.
+    ''' </summary>
+    Public Sub InTurn(ByVal ParamArray Steps() As System.Action)
+        Dim Done As Integer = 0
+        Dim Clock As New Timer With {.Interval = 300}
+        AddHandler Clock.Tick, Sub()
+                                   Done += 1
+                                   If Done = Steps.Length Then Clock.Stop()
+                                   Steps(Done - 1)()
+                               End Sub
+        Clock.Start()
+    End Sub
+
+    ''' <summary>
+    ''' The dialog on show: the window opened last.
+    ''' </summary>
+    Public Function Dialog() As Form
+        Return Application.OpenForms(Application.OpenForms.Count - 1)
+    End Function
+
+    ''' <summary>
     ''' Plays the map until Esc, pressed Milliseconds from now, or until play ends sooner.
     ''' </summary>
     Public Function PlayFor(ByVal Milliseconds As Integer) As String

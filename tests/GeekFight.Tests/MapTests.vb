@@ -86,5 +86,14 @@ Public Class MapTests
             Assert.Equal(Boxes(I).MapX, LoadedBoxes(I).MapX)
             Assert.Equal(Boxes(I).MapY, LoadedBoxes(I).MapY)
         Next
+
+        ' A map that can't be written is told in a message box, not taken for saved.
+        Dim Told As Form = Nothing
+        Game.After(300, Sub()
+                            Told = Game.Dialog()
+                            Told.Close()
+                        End Sub)
+        Map.SaveMap(IO.Path.Combine(File & ".missing", "map.map"), Saved, Enemies, Boxes)
+        Assert.NotNull(Told)
     End Sub
 End Class
