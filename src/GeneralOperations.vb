@@ -1006,11 +1006,12 @@ Public Module GeneralOperations
             End If
 
             If (Keyboard.Keys(KeyCode.J) = True) Then
-                ' Cancel returns an empty string, and CInt throws on empty or non-numeric text.
+                ' Cancel returns an empty string, and CInt throws on empty or non-numeric text, so
+                ' the map is laid only when all three answers are numbers.
                 Dim RockLayers As String = InputBox("Enter the number of rock layers", "Rock layers", 3)
                 Dim Trees As String = InputBox("Enter the number of trees", "Trees", 3)
                 Dim Water As String = InputBox("Enter the number of water ponds", "Water", 3)
-                Map.CreateRandomMap(Map.GameMap.GetLength(0), Map.GameMap.GetLength(1), CInt(RockLayers), CInt(Trees), CInt(Water))
+                If (IsNumeric(RockLayers) And IsNumeric(Trees) And IsNumeric(Water)) Then Map.CreateRandomMap(Map.GameMap.GetLength(0), Map.GameMap.GetLength(1), CInt(RockLayers), CInt(Trees), CInt(Water))
                 ' Cleared so the three dialogs do not reappear on the next frame.
                 Keyboard.Keys(KeyCode.J) = False
             End If
@@ -1147,12 +1148,13 @@ Public Module GeneralOperations
             If (Keyboard.Keys(KeyCode.E) = True) Then
                 KeyPressed = True
                 ' Two-tile-tall things anchor at the centre bottom of the tile below and clear
-                ' both tiles. Example: EyeX 48, EyeY 64 gives MapX 56, MapY 96.
+                ' both tiles, or only this one on the bottom row. Example: EyeX 48, EyeY 64 gives
+                ' MapX 56, MapY 96.
                 UserCharacter.MapX = EyeX + 8
                 UserCharacter.MapY = EyeY + 32
 
                 Map.GameMap(EyeX \ 16, EyeY \ 16) = Map.MapBlockType.EmptyBlock
-                Map.GameMap(EyeX \ 16, EyeY \ 16 + 1) = Map.MapBlockType.EmptyBlock
+                If (EyeY \ 16 + 1 < Map.GameMap.GetLength(1)) Then Map.GameMap(EyeX \ 16, EyeY \ 16 + 1) = Map.MapBlockType.EmptyBlock
 
                 UserCharacter.IsRendered = True
 
@@ -1200,7 +1202,7 @@ Public Module GeneralOperations
                 E.MapX = EyeX + 8
                 E.MapY = EyeY + 32
                 Map.GameMap(EyeX \ 16, EyeY \ 16) = Map.MapBlockType.EmptyBlock
-                Map.GameMap(EyeX \ 16, EyeY \ 16 + 1) = Map.MapBlockType.EmptyBlock
+                If (EyeY \ 16 + 1 < Map.GameMap.GetLength(1)) Then Map.GameMap(EyeX \ 16, EyeY \ 16 + 1) = Map.MapBlockType.EmptyBlock
 
                 For X = 0 To EnemyList.Count - 1
                     If (EnemyList(X).MapX = E.MapX And EnemyList(X).MapY = E.MapY) Then
@@ -1217,7 +1219,7 @@ Public Module GeneralOperations
                 E.MapX = EyeX + 8
                 E.MapY = EyeY + 32
                 Map.GameMap(EyeX \ 16, EyeY \ 16) = Map.MapBlockType.EmptyBlock
-                Map.GameMap(EyeX \ 16, EyeY \ 16 + 1) = Map.MapBlockType.EmptyBlock
+                If (EyeY \ 16 + 1 < Map.GameMap.GetLength(1)) Then Map.GameMap(EyeX \ 16, EyeY \ 16 + 1) = Map.MapBlockType.EmptyBlock
 
                 For X = 0 To EnemyList.Count - 1
                     If (EnemyList(X).MapX = E.MapX And EnemyList(X).MapY = E.MapY) Then
@@ -1234,7 +1236,7 @@ Public Module GeneralOperations
                 E.MapX = EyeX + 8
                 E.MapY = EyeY + 32
                 Map.GameMap(EyeX \ 16, EyeY \ 16) = Map.MapBlockType.EmptyBlock
-                Map.GameMap(EyeX \ 16, EyeY \ 16 + 1) = Map.MapBlockType.EmptyBlock
+                If (EyeY \ 16 + 1 < Map.GameMap.GetLength(1)) Then Map.GameMap(EyeX \ 16, EyeY \ 16 + 1) = Map.MapBlockType.EmptyBlock
 
                 For X = 0 To EnemyList.Count - 1
                     If (EnemyList(X).MapX = E.MapX And EnemyList(X).MapY = E.MapY) Then
@@ -1264,7 +1266,7 @@ Public Module GeneralOperations
                     E.MapX = EyeX + 8
                     E.MapY = EyeY + 32
                     Map.GameMap(EyeX \ 16, EyeY \ 16) = Map.MapBlockType.EmptyBlock
-                    Map.GameMap(EyeX \ 16, EyeY \ 16 + 1) = Map.MapBlockType.EmptyBlock
+                    If (EyeY \ 16 + 1 < Map.GameMap.GetLength(1)) Then Map.GameMap(EyeX \ 16, EyeY \ 16 + 1) = Map.MapBlockType.EmptyBlock
 
                     For X = 0 To EnemyList.Count - 1
                         If (EnemyList(X).MapX = E.MapX And EnemyList(X).MapY = E.MapY) Then
@@ -1296,7 +1298,7 @@ Public Module GeneralOperations
                     E.MapX = EyeX + 8
                     E.MapY = EyeY + 32
                     Map.GameMap(EyeX \ 16, EyeY \ 16) = Map.MapBlockType.EmptyBlock
-                    Map.GameMap(EyeX \ 16, EyeY \ 16 + 1) = Map.MapBlockType.EmptyBlock
+                    If (EyeY \ 16 + 1 < Map.GameMap.GetLength(1)) Then Map.GameMap(EyeX \ 16, EyeY \ 16 + 1) = Map.MapBlockType.EmptyBlock
 
                     For X = 0 To EnemyList.Count - 1
                         If (EnemyList(X).MapX = E.MapX And EnemyList(X).MapY = E.MapY) Then

@@ -63,9 +63,14 @@ Public Class MainForm
     ''' </summary>
     Private Sub EditorButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles EditorButton.Click
         If Not StartDisplay() Then Return
-        ' CInt throws on empty or non-numeric text, as in the editor's random map.
+        ' CInt throws on empty or non-numeric text, so a Cancel or a size that is not a number ends
+        ' the program, as the editor's Esc does.
         Dim MapWidth As String = InputBox("Enter the map width in blocks", "Map width", 100)
         Dim MapHeight As String = InputBox("Enter the map height in blocks", "Map height", 50)
+        If Not (IsNumeric(MapWidth) And IsNumeric(MapHeight)) Then
+            Me.Close()
+            Return
+        End If
         Map.CreateEmptyMap(CInt(MapWidth), CInt(MapHeight))
         RenderingMapSub()
         Me.Close()

@@ -103,4 +103,42 @@ Public Class MainFormTests
         Assert.Equal(48.0F, Enemy.MapY)
         Assert.False(UserCharacter.IsRendered)
     End Sub
+
+    ''' <summary>
+    ''' Job 13 with its dialogs: key 6 places a gate named as typed, J with its three questions
+    ''' cancelled lays no random map, and the hero can be set on the bottom row.
+    ''' </summary>
+    <Fact>
+    Public Sub EditorPlacesAGateSkipsACancelledRandomMapAndSetsTheHeroOnTheBottomRow()
+        Game.Start()
+        Map.CreateEmptyMap(40, 20)
+        Dim Blocks(,) As Map.MapBlockType = CType(Map.GameMap.Clone(), Map.MapBlockType(,))
+        Keyboard.Keys(KeyCode.D6) = True
+        Game.InTurn(Sub()
+                        Dim Name As TextReadWindow = Game.Dialog()
+                        Name.Controls("TextBox1").Text = "door"
+                        CType(Name.Controls("Button1"), Button).PerformClick()
+                    End Sub,
+                    Sub() Keyboard.Keys(KeyCode.J) = True,
+                    Sub() Game.Dialog().Close(),
+                    Sub() Game.Dialog().Close(),
+                    Sub() Game.Dialog().Close(),
+                    Sub()
+                        Keyboard.Keys(KeyCode.LShift) = True
+                        Keyboard.Keys(KeyCode.Down) = True
+                    End Sub,
+                    Sub()
+                        Keyboard.Keys(KeyCode.LShift) = False
+                        Keyboard.Keys(KeyCode.E) = True
+                    End Sub,
+                    AddressOf Game.CloseWindows)
+        RenderingMapSub()
+        Dim Door As Gate = Assert.IsType(Of Gate)(Assert.Single(EnemyList))
+        Assert.Equal("door", Door.ObjectName)
+        Assert.Equal(64.0F, Door.MapY)
+        Assert.Equal(Blocks(20, 16), Map.GameMap(20, 16))
+        Assert.Equal(Blocks(20, 10), Map.GameMap(20, 10))
+        Assert.True(UserCharacter.IsRendered)
+        Assert.Equal(19 * 16 + 32.0F, UserCharacter.MapY)
+    End Sub
 End Class
