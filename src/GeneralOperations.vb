@@ -157,7 +157,7 @@ Public Module GeneralOperations
                 End If
             Next
 
-            MapID = 0
+            MapID = -1
 
             While (GameWindow.IsClosed = False)
 

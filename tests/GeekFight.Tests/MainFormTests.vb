@@ -32,6 +32,26 @@ Public Class MainFormTests
     End Sub
 
     ''' <summary>
+    ''' With no maps to list, Enter and 2 choose nothing, and Esc still ends the welcome screen.
+    ''' </summary>
+    <Fact>
+    Public Sub WelcomeScreenWithNoMapsPlaysNothing()
+        Dim Folder As String = IO.Path.Combine(Application.StartupPath, "maps")
+        IO.Directory.Move(Folder, Folder & ".away")
+        Try
+            IO.Directory.CreateDirectory(Folder)
+            Game.Start()
+            Keyboard.Keys(KeyCode.Enter) = True
+            Keyboard.Keys(KeyCode.D2) = True
+            Game.After(300, Sub() Keyboard.Keys(KeyCode.Escape) = True)
+            Assert.Equal("End", RenderWelcomeScreen())
+        Finally
+            IO.Directory.Delete(Folder)
+            IO.Directory.Move(Folder & ".away", Folder)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Jobs 3 and 10: the hero walks right into an Action, whose text ends play; the camera
     ''' follows him.
     ''' </summary>
