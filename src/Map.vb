@@ -273,7 +273,7 @@ RightWaterFallsSuccess:
     Public ViewXShift, ViewYShift As Integer
     Public Sub RenderMap(ByVal RenderWater As Boolean)
         'animate
-        Dim FrameNumber = Environment.TickCount Mod 1000
+        Dim FrameNumber = (Environment.TickCount And Integer.MaxValue) Mod 1000
         ' FrameNumber is inferred as Integer, so the Double is rounded. For example, TickCount Mod
         ' 1000 = 500 gives 7.5, stored as 8. Frames 0 to 15 are used, one full cycle per second.
         FrameNumber = FrameNumber / 1000.0 * 15
@@ -411,7 +411,7 @@ RightWaterFallsSuccess:
     ''' </summary>
     Public Sub RenderWaterInMap()
         'animate
-        Dim FrameNumber = Environment.TickCount Mod 1000
+        Dim FrameNumber = (Environment.TickCount And Integer.MaxValue) Mod 1000
         FrameNumber = FrameNumber / 1000.0 * 15
         BrickShapes(3) = WaterMotion(FrameNumber)
         ViewX1 = EyeX - MidDisplayX - 16
@@ -704,10 +704,10 @@ RightWaterFallsSuccess:
             'Laod Wallpaper
             If IO.File.Exists(IO.Path.GetDirectoryName(FileName) & "\" & IO.Path.GetFileNameWithoutExtension(FileName) & ".jpg") Then
                 Wallpaper.WallpaperImg = New Surface(IO.Path.GetDirectoryName(FileName) & "\" & IO.Path.GetFileNameWithoutExtension(FileName) & ".jpg")
-                ' A wallpaper narrower than the display is stretched to the display size. That
-                ' makes WallpaperWidth 0 and the ratio 0, so the wallpaper stays still, and the
+                ' A wallpaper narrower or lower than the display is stretched to the display size.
+                ' That makes WallpaperWidth 0 and the ratio 0, so the wallpaper stays still, and the
                 ' checks below then set WallpaperWidth to the full image width.
-                If Wallpaper.WallpaperImg.DisplayWidth < MyDisplayWidth Then
+                If Wallpaper.WallpaperImg.DisplayWidth < MyDisplayWidth Or Wallpaper.WallpaperImg.DisplayHeight < MyDisplayHeight Then
                     Wallpaper.WallpaperImg.DisplaySize = New Size(MyDisplayWidth, MyDisplayHeight)
                 End If
                 Wallpaper.WallpaperWidth = Wallpaper.WallpaperImg.DisplayWidth - MyDisplayWidth

@@ -23,7 +23,8 @@ Public Class Smoke
         MyBase.Gravity = 0
         MyBase.MaxGravity = 0
         MyBase.StandOnBlocks = New List(Of Map.MapBlockType)()
-        TimeCounter = Environment.TickCount
+        ' Backdated past 500 ms, so the first draw starts the puff at its anchor.
+        TimeCounter = Environment.TickCount - 501
         CreatureSprites = CType(GeekFight.GeneralOperations.SpriteList.Item("smoke"), AgateLib.Sprites.Sprite)
         CreatureSprites.CurrentFrameIndex = 0
     End Sub
