@@ -109,12 +109,12 @@ Public Class MainFormTests
         Game.Start()
         Map.CreateEmptyMap(40, 20)
         Keyboard.Keys(KeyCode.D2) = True
-        Game.After(300, Sub()
-                            Keyboard.Keys(KeyCode.D2) = False
-                            Keyboard.Keys(KeyCode.Right) = True
-                            Keyboard.Keys(KeyCode.R) = True
-                            Game.After(300, AddressOf Game.CloseWindows)
-                        End Sub)
+        Game.InTurn(Sub()
+                        Keyboard.Keys(KeyCode.D2) = False
+                        Keyboard.Keys(KeyCode.Right) = True
+                        Keyboard.Keys(KeyCode.R) = True
+                    End Sub,
+                    AddressOf Game.CloseWindows)
         RenderingMapSub()
         Assert.Equal(Map.MapBlockType.BrickBlock, Map.GameMap(2, 2))
         Dim Enemy As BaseCreature = Assert.Single(EnemyList)
