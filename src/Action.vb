@@ -9,13 +9,13 @@ Public Class Action
     Public ActionType As String = "..."
     Public MsgTimer As Long = 0
     Public RenderMsg As Boolean = True
-    Private TextSurface As FontSurface
+    Private Shared TextSurface As FontSurface
     Private MsgBoxWidth As Integer = 0
     Private MsgBoxHeight As Integer = 0
 
     Public Sub New()
         MsgTimer = Environment.TickCount
-        TextSurface = New FontSurface("Times", 10, FontStyle.Bold)
+        If TextSurface Is Nothing Then TextSurface = New FontSurface("Times", 10, FontStyle.Bold)
 
         CreatureType = CretureTypeEnum.CreatureType_Action
         HPEffect = 0
