@@ -45,7 +45,7 @@ Public Class Action
     Public Overrides Sub RenderCreature()
         ' Triangle wave over two seconds: falls from 1 to 0 in odd seconds and rises again in even
         ' ones, e.g. tick 2250 gives 0.25, 3250 gives 0.75.
-        Dim alpha As Double = CDbl((Environment.TickCount Mod 1000) / 1000)
+        Dim alpha As Double = (Environment.TickCount Mod 1000) / 1000
         alpha = 1 - alpha
         If (Environment.TickCount \ 1000) Mod 2 = 0 Then
             alpha = 1 - alpha
@@ -79,7 +79,7 @@ Public Class Action
 
                     If len < ActionType.Length Then
                         ' Opacity follows the revealed fraction, e.g. 2 of 4 letters gives 127.
-                        TextSurface.Color = Color.FromArgb(CInt(CDbl(len) / ActionType.Length * 255), 255, 255, 255)
+                        TextSurface.Color = Color.FromArgb(CInt(len / ActionType.Length * 255), 255, 255, 255)
                         TextSurface.DrawText(render_x + 2, render_y + 2, ActionType.Substring(0, CInt(len)))
                     Else
                         TextSurface.Color = Color.FromArgb(255, 255, 255, 255)
@@ -88,7 +88,7 @@ Public Class Action
                     ' Sprite is drawn at half its pulsing opacity while the message shows.
                     CreatureSprites.Alpha = CreatureSprites.Alpha / 2
                 End If
-                CreatureSprites.Draw(CSng(MapX - Map.ViewX1 + Map.ViewXShift - HalfWidth + SpriteXShift), CSng(MapY - Map.ViewY1 + Map.ViewYShift - CreatureHeight + SpriteYShift))
+                CreatureSprites.Draw(MapX - Map.ViewX1 + Map.ViewXShift - HalfWidth + SpriteXShift, MapY - Map.ViewY1 + Map.ViewYShift - CreatureHeight + SpriteYShift)
             End If
         End If
 

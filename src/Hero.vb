@@ -55,7 +55,7 @@ Public Class Hero
         Me.RunningSound = New SoundBuffer(Application.StartupPath + "\audio\run.wav")
     End Sub
     Public Overrides Sub UpdateLocation(ByVal Info As Object)
-        Dim LastTimeStanding As Single
+        Dim XBeforeMove As Single
         Dim PlayRunningSound As Boolean = False
         If Not IsInDemoMode Then
             If Me.CoveredWithWater Then
@@ -106,7 +106,7 @@ Public Class Hero
         Me.Unaffected -= 1
         If (Me.Unaffected < 0) Then Me.Unaffected = 0
         ' X before the move, used below to tell whether the hero actually moved while standing.
-        LastTimeStanding = Me.MapX
+        XBeforeMove = Me.MapX
 
         MyBase.UpdateLocation(Info)
         If (Me.IsStanding = False) Then
@@ -121,7 +121,7 @@ Public Class Hero
                 ' VB gives \ precedence over Mod, so this is (MapX \ 10) Mod 4: frames 2, 0, 2, 1
                 ' change every 10 px. E.g. MapX 125 gives 0, so frame 2. Left-facing frames are 4
                 ' higher.
-                Dim Frame As Integer = CInt(Me.MapX \ 10 Mod 4)
+                Dim Frame As Integer = Me.MapX \ 10 Mod 4
                 If Frame = 0 Then Me.RenderStage = 2
                 If Frame = 1 Then Me.RenderStage = 0
                 If Frame = 2 Then Me.RenderStage = 2
@@ -133,7 +133,7 @@ Public Class Hero
         End If
 
 
-        If LastTimeStanding <> Me.MapX And Me.IsStanding Then PlayRunningSound = True
+        If XBeforeMove <> Me.MapX And Me.IsStanding Then PlayRunningSound = True
         ' Play is called only when not already playing, so the loop isn't restarted every step.
         If PlayRunningSound = True And Not (RunningSound.IsPlaying) Then
             RunningSound.Play()

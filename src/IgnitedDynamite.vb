@@ -12,7 +12,7 @@ Public Class IgnitedDynamite
     Dim PixelColor As New List(Of Color)
     Public Sub New(ByVal X As Integer, ByVal Y As Integer, ByVal AccX As Double, ByVal AccY As Double)
         DynamiteMode = DynamiteState.DynamiteStillIgnited : IsRendered = True : MapX = X : MapY = Y : Me.AccX = AccX : Me.AccY = AccY
-        RenderStage = 0 : CreatureWidth = 16 : CreatureHeight = 16 : HalfWidth = CreatureWidth \ 2 - 0 : HalfHeight = CreatureHeight \ 2 - 0
+        RenderStage = 0 : CreatureWidth = 16 : CreatureHeight = 16 : HalfWidth = CreatureWidth \ 2 : HalfHeight = CreatureHeight \ 2
         IsAffectedByGravity = True : CanBounce = False
         Gravity = 0.1 : MaxGravity = 10 : StandOnBlocks = New List(Of Map.MapBlockType) : StandOnBlocks.Add(Map.MapBlockType.BrickBlock)
         StandOnBlocks.Add(Map.MapBlockType.RocksBlock) : StandOnBlocks.Add(Map.MapBlockType.GrassBlock) : IsStanding = False

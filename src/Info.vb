@@ -66,7 +66,7 @@ Public Class Info
             Dim Write As Long = (Environment.TickCount - Me.MsgTimer) \ 100
             If (Write < Me.Message.Length) Then
                 ' Text opacity grows with the fraction typed so far.
-                TextSurface.Color = Color.FromArgb(CInt(Write / CDbl(Message.Length) * 255), 255, 255, 255)
+                TextSurface.Color = Color.FromArgb(CInt(Write / Message.Length * 255), 255, 255, 255)
                 TextSurface.DrawText(NewX + 2, NewY + 2, Me.Message.Substring(0, Write))
             Else
                 TextSurface.Color = Color.FromArgb(255, 255, 255, 255)

@@ -10,7 +10,7 @@ Public Class MonkeyEnemy
     Private SideCounter As Integer = 0
     Private Side As Integer
     Sub New()
-        MyBase.CreatureType = GeekFight.CretureTypeEnum.CreatureType_Monkey
+        MyBase.CreatureType = CretureTypeEnum.CreatureType_Monkey
         R = GeneralOperations.RandomNumberGenerator
         MyBase.HPEffect = 2
         MyBase.IsRendered = True
@@ -23,7 +23,7 @@ Public Class MonkeyEnemy
         MyBase.StandOnBlocks.Add(Map.MapBlockType.RocksBlock)
         MyBase.StandOnBlocks.Add(Map.MapBlockType.GrassBlock)
         MyBase.StandOnBlocks.Add(Map.MapBlockType.TreeBranches)
-        MyBase.Direction = GeekFight.CreatueXDirection.RightDirection
+        MyBase.Direction = CreatueXDirection.RightDirection
         MyBase.RenderStage = 0
         MyBase.CreatureWidth = 25
         MyBase.CreatureHeight = 26
@@ -33,7 +33,7 @@ Public Class MonkeyEnemy
         MyBase.CanBounce = False
         MyBase.Gravity = 0.1F
         MyBase.MaxGravity = 10
-        CreatureSprites = CType(GeekFight.GeneralOperations.SpriteList.Item("monkey enemy"), AgateLib.Sprites.Sprite)
+        CreatureSprites = SpriteList.Item("monkey enemy")
         CreatureSprites.CurrentFrameIndex = 1
         MyBase.SpriteXShift = -4
     End Sub
@@ -60,7 +60,7 @@ Public Class MonkeyEnemy
             Else
                 MyBase.AccX = 0
             End If
-            MyBase.Direction = GeekFight.CreatueXDirection.RightDirection
+            MyBase.Direction = CreatueXDirection.RightDirection
         End If
         If Side = 1 Then
             If Not MyBase.IsStanding Then
@@ -68,7 +68,7 @@ Public Class MonkeyEnemy
             Else
                 MyBase.AccX = 0
             End If
-            MyBase.Direction = GeekFight.CreatueXDirection.LeftDirection
+            MyBase.Direction = CreatueXDirection.LeftDirection
         End If
         ' Frames are 0/2 for airborne right/left and 1/3 for standing right/left.
         If Not MyBase.IsStanding Then

@@ -23,13 +23,13 @@ Public Class PresistantEnemy
         RenderStage = 0
         CreatureWidth = 25
         CreatureHeight = 32
-        HalfWidth = (CreatureWidth \ 2 - 0)
-        HalfHeight = (CreatureHeight \ 2 - 0)
+        HalfWidth = CreatureWidth \ 2
+        HalfHeight = CreatureHeight \ 2
         IsAffectedByGravity = True
         CanBounce = False
         Gravity = 0.1F
         MaxGravity = 10
-        CreatureSprites = CType(GeneralOperations.SpriteList("presistant enemy"), AgateLib.Sprites.Sprite)
+        CreatureSprites = SpriteList.Item("presistant enemy")
         CreatureSprites.CurrentFrameIndex = 1
     End Sub
     Public Overrides Sub UpdateLocation(ByVal Info As Object)

@@ -8,7 +8,7 @@ Public Class Smoke
     Inherits BaseCreature
     Private TimeCounter As Long
     Sub New()
-        MyBase.CreatureType = GeekFight.CretureTypeEnum.CreatureType_Smoke
+        MyBase.CreatureType = CretureTypeEnum.CreatureType_Smoke
         MyBase.HPEffect = 0
         MyBase.IsRendered = True
         MyBase.AccX = 0
@@ -16,8 +16,8 @@ Public Class Smoke
         MyBase.RenderStage = 0
         MyBase.CreatureWidth = 16
         MyBase.CreatureHeight = 16
-        MyBase.HalfWidth = (MyBase.CreatureWidth \ 2 - 0)
-        MyBase.HalfHeight = (MyBase.CreatureHeight \ 2 - 0)
+        MyBase.HalfWidth = MyBase.CreatureWidth \ 2
+        MyBase.HalfHeight = MyBase.CreatureHeight \ 2
         MyBase.IsAffectedByGravity = False
         MyBase.CanBounce = False
         MyBase.Gravity = 0
@@ -25,7 +25,7 @@ Public Class Smoke
         MyBase.StandOnBlocks = New List(Of Map.MapBlockType)()
         ' Backdated past 500 ms, so the first draw starts the puff at its anchor.
         TimeCounter = Environment.TickCount - 501
-        CreatureSprites = CType(GeekFight.GeneralOperations.SpriteList.Item("smoke"), AgateLib.Sprites.Sprite)
+        CreatureSprites = SpriteList.Item("smoke")
         CreatureSprites.CurrentFrameIndex = 0
     End Sub
     ''' <summary>
@@ -72,7 +72,7 @@ Public Class Smoke
             End If
             CreatureSprites.CurrentFrameIndex = RenderStage
             CreatureSprites.Alpha = Alpha
-            CreatureSprites.Draw(CType(TmpX - Map.ViewX1 + Map.ViewXShift - HalfWidth + SpriteXShift, Single), CType(TmpY - Map.ViewY1 + Map.ViewYShift - CreatureHeight + SpriteYShift, Single))
+            CreatureSprites.Draw(TmpX - Map.ViewX1 + Map.ViewXShift - HalfWidth + SpriteXShift, TmpY - Map.ViewY1 + Map.ViewYShift - CreatureHeight + SpriteYShift)
         End If
     End Sub
 End Class

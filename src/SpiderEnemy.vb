@@ -17,14 +17,14 @@ Public Class SpiderEnemy
     Private Timer As Integer = -1
     Private DownOrUp As Integer = -1
     Sub New()
-        MyBase.CreatureType = GeekFight.CretureTypeEnum.CreatureType_SpiderEnemy
+        MyBase.CreatureType = CretureTypeEnum.CreatureType_SpiderEnemy
         MyBase.HPEffect = 10
         MyBase.IsRendered = True
         MyBase.MapX = 50
         MyBase.MapY = 30
         MyBase.AccY = 0
         MyBase.StandOnBlocks = New System.Collections.Generic.List(Of Map.MapBlockType)()
-        MyBase.Direction = GeekFight.CreatueXDirection.RightDirection
+        MyBase.Direction = CreatueXDirection.RightDirection
         MyBase.RenderStage = 0
         MyBase.CreatureWidth = 40
         MyBase.CreatureHeight = 34
@@ -32,7 +32,7 @@ Public Class SpiderEnemy
         MyBase.HalfHeight = (MyBase.CreatureHeight \ 2)
         MyBase.IsAffectedByGravity = False
         MyBase.CanBounce = False
-        CreatureSprites = CType(GeekFight.GeneralOperations.SpriteList.Item("spider"), AgateLib.Sprites.Sprite)
+        CreatureSprites = SpriteList.Item("spider")
         CreatureSprites.CurrentFrameIndex = 1
     End Sub
     Public Overrides Sub UpdateLocation(ByVal Info As Object)
@@ -100,6 +100,6 @@ Public Class SpiderEnemy
         Display.DrawLine(A, B, Color.FromArgb(200, 255, 255, 255))
 
         CreatureSprites.CurrentFrameIndex = RenderStage
-        CreatureSprites.Draw(CSng(X1), CSng(Y1))
+        CreatureSprites.Draw(X1, Y1)
     End Sub
 End Class

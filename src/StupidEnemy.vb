@@ -22,13 +22,13 @@ Public Class StupidEnemy
         RenderStage = 0
         CreatureWidth = 22
         CreatureHeight = 32
-        HalfWidth = (CreatureWidth \ 2 - 0)
-        HalfHeight = (CreatureHeight \ 2 - 0)
+        HalfWidth = CreatureWidth \ 2
+        HalfHeight = CreatureHeight \ 2
         IsAffectedByGravity = True
         CanBounce = False
         Gravity = 0.1F
         MaxGravity = 10
-        CreatureSprites = CType(GeneralOperations.SpriteList("stupid enemy"), AgateLib.Sprites.Sprite)
+        CreatureSprites = SpriteList.Item("stupid enemy")
         CreatureSprites.CurrentFrameIndex = 1
     End Sub
     Public Overrides Sub UpdateLocation(ByVal Info As Object)
