@@ -86,20 +86,20 @@ Public Class BaseCreature
         'Find out if support the character and if it does set the boundries
         Dim XBoundry As Integer
         Dim YBoundry As Integer
-        Dim BottomBoundry As Integer
-        Dim ColTmp As Integer
-        Dim RowTmp As Integer
-        ' Only the leading edge is tested. RowTmp to ColTmp spans the tile rows the body covers at
-        ' NewY, e.g. NewY 100 with height 32 gives rows 69\16=4 to 99\16=6.
+        Dim HeadBoundry As Integer
+        Dim BottomRow As Integer
+        Dim TopRow As Integer
+        ' Only the leading edge is tested. TopRow to BottomRow spans the tile rows the body covers
+        ' at NewY, e.g. NewY 100 with height 32 gives rows 69\16=4 to 99\16=6.
         If Me.AccX < 0 Then
             XBoundry = CInt(NewX - Me.HalfWidth)
-            YBoundry = CInt((NewY - 1))
-            BottomBoundry = CInt(NewY - Me.CreatureHeight + 1)
-            RowTmp = BottomBoundry \ 16
-            ColTmp = YBoundry \ 16
+            YBoundry = CInt(NewY - 1)
+            HeadBoundry = CInt(NewY - Me.CreatureHeight + 1)
+            TopRow = HeadBoundry \ 16
+            BottomRow = YBoundry \ 16
             XBoundry \= 16
             For ChecklistIndex As Integer = 0 To Me.StandOnBlocks.Count - 1
-                For J As Integer = RowTmp To ColTmp
+                For J As Integer = TopRow To BottomRow
                     'create a boundry and make sure thay support afersome adjustment
                     If (Me.StandOnBlocks(ChecklistIndex) = GameMap(XBoundry, J)) Then
                         ' Blocked: keep the old X. Bouncing reverses at two thirds of the speed,
@@ -108,31 +108,31 @@ Public Class BaseCreature
                         If (Me.CanBounce) Then : Me.AccX = -Me.AccX / 1.5
                         Else : Me.AccX = 0
                         End If
-                        GoTo ufa
+                        GoTo LeftWallChecked
                     End If
                 Next
             Next
-ufa:
+LeftWallChecked:
         ElseIf Me.AccX > 0 Then ' this is going right So Support the right side
             XBoundry = CInt(NewX + Me.HalfWidth)
-            YBoundry = CInt((NewY - 1))
-            BottomBoundry = CInt(NewY - Me.CreatureHeight + 1)
-            RowTmp = BottomBoundry \ 16
-            ColTmp = YBoundry \ 16
+            YBoundry = CInt(NewY - 1)
+            HeadBoundry = CInt(NewY - Me.CreatureHeight + 1)
+            TopRow = HeadBoundry \ 16
+            BottomRow = YBoundry \ 16
             XBoundry \= 16
             For ChecklistIndex As Integer = 0 To Me.StandOnBlocks.Count - 1
-                For J As Integer = RowTmp To ColTmp
+                For J As Integer = TopRow To BottomRow
                     'create a boundry and make sure thay support afersome adjustment
                     If (Me.StandOnBlocks(ChecklistIndex) = GameMap(XBoundry, J)) Then
                         NewX = MapX
                         If (Me.CanBounce) Then : Me.AccX = -Me.AccX / 1.5
                         Else : Me.AccX = 0
                         End If
-                        GoTo mfu
+                        GoTo RightWallChecked
                     End If
                 Next
             Next
-mfu:
+RightWallChecked:
 
         End If
         ' The vertical test uses the old MapX, so the column span ignores this step's horizontal
@@ -145,7 +145,7 @@ mfu:
         Dim LeftBoundry As Integer = LeftX \ 16
         Dim RigthBoundry As Integer = RigthX \ 16
         Dim TopBoundry As Integer = TopY \ 16
-        Dim BottomBoundry2 As Integer = BottomY \ 16
+        Dim BottomBoundry As Integer = BottomY \ 16
 
 
         ' Within 3 tiles of any map edge the creature is switched off for good, because
@@ -155,7 +155,7 @@ mfu:
             Me.IsRendered = False
             Return
         End If
-        If BottomBoundry2 >= GameMap.GetLength(1) - 3 Or TopBoundry < 3 Then
+        If BottomBoundry >= GameMap.GetLength(1) - 3 Or TopBoundry < 3 Then
             Me.IsRendered = False
             Return
         End If
@@ -163,7 +163,7 @@ mfu:
             Me.CoveredWithWater = False
             For I As Integer = LeftBoundry To RigthBoundry
 
-                If GameMap(I, BottomBoundry2) = MapBlockType.WaterBlock Or GameMap(I, TopBoundry) = MapBlockType.WaterBlock Then
+                If GameMap(I, BottomBoundry) = MapBlockType.WaterBlock Or GameMap(I, TopBoundry) = MapBlockType.WaterBlock Then
                     Me.SteppedInWater = True
                 End If
                 ' Row TopBoundry + 1 holds the top of the head, so this means the head is under
@@ -176,24 +176,24 @@ mfu:
             If (Me.AccY >= 0) Then
                 Me.IsStanding = False
                 Dim Standing As Boolean = False
-                Dim DestroyWeapon As Boolean = False
+                Dim HitBlock As Boolean = False
                 For CheckListIndex As Integer = 0 To Me.StandOnBlocks.Count - 1
                     For I As Integer = LeftBoundry To RigthBoundry
-                        If Me.StandOnBlocks(CheckListIndex) = GameMap(I, BottomBoundry2) Then 'hit bottom 
-                            DestroyWeapon = True
-                            GoTo slobodna
+                        If Me.StandOnBlocks(CheckListIndex) = GameMap(I, BottomBoundry) Then 'hit bottom 
+                            HitBlock = True
+                            GoTo FloorChecked
                         End If
                     Next
                 Next
-slobodna:
-                If (DestroyWeapon = True) Then
+FloorChecked:
+                If (HitBlock = True) Then
                     If (Me.CanBounce) Then
                         ' Only a downward speed is flipped, e.g. 9 becomes -6.
                         If (Me.AccY > 0) Then : Me.AccY = -Me.AccY / 1.5 : End If
                     Else
                         ' Snap the feet to the top of the solid row, e.g. BottomY 96 gives row 6
                         ' and NewY 96.
-                        Me.AccY = 0 : NewY = BottomBoundry2 * 16 : Me.IsStanding = True
+                        Me.AccY = 0 : NewY = BottomBoundry * 16 : Me.IsStanding = True
                     End If
                     Standing = True
                 End If
@@ -208,19 +208,19 @@ slobodna:
             Else
                 Me.IsStanding = False
                 Dim ClingToAbove As Boolean = False
-                Dim DestroyWeapon As Boolean = False
+                Dim HitBlock As Boolean = False
                 For CheckListIndex As Integer = 0 To Me.StandOnBlocks.Count - 1
                     For I As Integer = LeftBoundry To RigthBoundry
                         ' Moving up: test the row just above the head. A hit changes AccY but not
                         ' NewY.
                         If Me.StandOnBlocks(CheckListIndex) = GameMap(I, TopBoundry) Then ' need to check top 
-                            DestroyWeapon = True
-                            GoTo irupcija
+                            HitBlock = True
+                            GoTo CeilingChecked
                         End If
                     Next
                 Next
-irupcija:
-                If (DestroyWeapon = True) Then
+CeilingChecked:
+                If (HitBlock = True) Then
                     If (Me.CanBounce) Then
                         If (Me.AccY < 0) Then : Me.AccY = -Me.AccY / 1.5 : End If
                     Else
@@ -257,15 +257,15 @@ irupcija:
     ''' </summary>
     Public Function DoesObjectCollideWithCreature(ByVal ObjX As Single, ByVal ObjY As Single, ByVal ObjWidth As Integer, ByVal ObjHeight As Integer) As Boolean
 
-        Dim ObjLeftX As Integer = CInt((ObjX - ObjWidth / 2))
-        Dim ObjRightX As Integer = CInt((ObjX + ObjWidth / 2))
-        Dim ObjTopY As Integer = CInt((ObjY - ObjHeight))
-        Dim ObjBottomY As Integer = CInt((ObjY))
+        Dim ObjLeftX As Integer = CInt(ObjX - ObjWidth / 2)
+        Dim ObjRightX As Integer = CInt(ObjX + ObjWidth / 2)
+        Dim ObjTopY As Integer = CInt(ObjY - ObjHeight)
+        Dim ObjBottomY As Integer = CInt(ObjY)
 
-        Dim LeftX As Integer = CInt((MapX - Me.CreatureWidth / 2))
-        Dim RigthX As Integer = CInt((MapX + Me.CreatureWidth / 2))
-        Dim TopY As Integer = CInt((MapY - Me.CreatureHeight))
-        Dim BottomY As Integer = CInt((MapY))
+        Dim LeftX As Integer = CInt(MapX - Me.CreatureWidth / 2)
+        Dim RigthX As Integer = CInt(MapX + Me.CreatureWidth / 2)
+        Dim TopY As Integer = CInt(MapY - Me.CreatureHeight)
+        Dim BottomY As Integer = CInt(MapY)
         If (ObjLeftX >= LeftX And ObjLeftX <= RigthX) OrElse (ObjRightX >= LeftX And ObjRightX <= RigthX) OrElse _
             (ObjLeftX >= LeftX And ObjRightX <= RigthX) OrElse (LeftX >= ObjLeftX And RigthX <= ObjRightX) Then
             If (ObjTopY >= TopY And ObjTopY <= BottomY) OrElse (ObjBottomY >= TopY And ObjBottomY <= BottomY) OrElse _
