@@ -121,8 +121,8 @@ Public Module Map
         Next
         'Water Ponds
         For Water = 0 To MaxWaterPonds - 1
-            ' PondHeight is used as the number of columns the pond spans, 3 to 9.
-            Dim PondHeight As Integer = RandomNumber.Next(3, 10)
+            ' PondWidth is the number of columns the pond spans, 3 to 9.
+            Dim PondWidth As Integer = RandomNumber.Next(3, 10)
             ' Random.Next throws when MapWidth is below 21, because the lower bound 10 would pass
             ' the upper bound MapWidth - 11. The rightmost pond column is at most MapWidth - 12 +
             ' 8 = MapWidth - 4.
@@ -135,7 +135,7 @@ Public Module Map
             For J = 0 To MapHeight - 1
                 FoundAblock = True
                 PondY = J
-                For I = 0 To PondHeight - 1
+                For I = 0 To PondWidth - 1
                     If GameMap(PondX + I, J) <> MapBlockType.RocksBlock Then
                         FoundAblock = False
                     End If
@@ -151,7 +151,7 @@ Public Module Map
                 If PondY = MapHeight - 1 Then
                     Exit For
                 End If
-                For I = 0 To PondHeight - 1
+                For I = 0 To PondWidth - 1
                     GameMap(PondX + I, PondY) = MapBlockType.WaterBlock
                 Next
                 PondY += 1
@@ -159,11 +159,11 @@ Public Module Map
                 ' left. Example: 8 wide, a shift of 3 leaves 5, then Next(0, 5) might give 2, so
                 ' the next row is 2 wide and starts 3 columns further right. A row under 2 wide
                 ' ends the pond.
-                Dim SeparateWidth As Integer = RandomNumber.Next(0, PondHeight)
+                Dim SeparateWidth As Integer = RandomNumber.Next(0, PondWidth)
                 PondX += SeparateWidth
-                PondHeight -= SeparateWidth
-                PondHeight = RandomNumber.Next(0, PondHeight)
-                If PondHeight < 2 Then
+                PondWidth -= SeparateWidth
+                PondWidth = RandomNumber.Next(0, PondWidth)
+                If PondWidth < 2 Then
                     Exit Do
                 End If
             Loop
@@ -280,9 +280,9 @@ RightWaterFallsSuccess:
         ' Slot 3 (WaterBlock) gets the current frame on every call. RenderMap(False) empties it so
         ' water is skipped, and RenderWaterInMap sets it again to draw water alone in a later
         ' pass.
-        BrickShapes(3) = WaterMotion(FrameNumber)
+        BrickShapes(MapBlockType.WaterBlock) = WaterMotion(FrameNumber)
         If Not RenderWater Then
-            BrickShapes(3) = Nothing
+            BrickShapes(MapBlockType.WaterBlock) = Nothing
         End If
         ' The view is the display centred on the eye, plus a 16-pixel margin on each side, in
         ' pixels. At a map edge it is pinned to that edge. When the map is smaller than the
@@ -354,8 +354,8 @@ RightWaterFallsSuccess:
         End If
         If Wallpaper.UseWallpaper Then
             'Draw the wallpaper in the correct place
-            Dim WallX As Integer = (CInt(ViewX1) * Wallpaper.WallpaperXRatio)
-            Dim WallY As Integer = (CInt(ViewY1) * Wallpaper.WallpaperYRatio)
+            Dim WallX As Integer = ViewX1 * Wallpaper.WallpaperXRatio
+            Dim WallY As Integer = ViewY1 * Wallpaper.WallpaperYRatio
             Dim OriginalRect As New Rectangle(WallX, WallY, MyDisplayWidth, MyDisplayHeight)
 
             'since the World coordinates can contain fractional component, the drawing method will take fractional component
@@ -413,7 +413,7 @@ RightWaterFallsSuccess:
         'animate
         Dim FrameNumber = (Environment.TickCount And Integer.MaxValue) Mod 1000
         FrameNumber = FrameNumber / 1000.0 * 15
-        BrickShapes(3) = WaterMotion(FrameNumber)
+        BrickShapes(MapBlockType.WaterBlock) = WaterMotion(FrameNumber)
         ViewX1 = EyeX - MidDisplayX - 16
         ViewX2 = EyeX + MidDisplayX + 16
         If ViewX1 >= 0 And ViewX2 <= MapActualWidth Then
