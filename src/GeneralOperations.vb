@@ -53,18 +53,14 @@ Public Module GeneralOperations
     ''' </summary>
     Public Function RenderWelcomeScreen() As String
         Do
-            Dim FontColor As Integer = 0
             Dim FontSurf As New FontSurface("Times", 30, FontStyle.Bold)
             Dim Alpha As Double = 0
             Dim Alpha2 As Double = 0
             Dim MX As Double
-            Dim MY As Integer
             Dim MDX As Double = 1
             Dim Controls As Integer
-            Dim MapDX As Double = 1
             Dim MDY As Double = 1
-            Dim FontSurf22 As New FontSurface("Times", 10, FontStyle.Bold)
-            Dim MapDY As Double = 1
+            Dim SmallFontSurf As New FontSurface("Times", 10, FontStyle.Bold)
             Dim MapID As Integer
             GameTime2 = Environment.TickCount
 
@@ -81,13 +77,12 @@ Public Module GeneralOperations
             GameTime2 = GameTime1
             GameTimeDiff = 0
 
-            Dim AlreadyFired As Boolean = False  '' this variable to avoid firing continuously
 
             Map.LoadMap(Application.StartupPath & "\opening.map", UserCharacter, EnemyList, BoxList)
 
             ' First demo target: half the map width in pixels, measured before any padding below.
             ' Example: 40 columns * 16 / 2 = 320.
-            Dim TempX As Integer = Map.GameMap.GetLength(0) * 16 / 2
+            Dim DemoTargetX As Integer = Map.GameMap.GetLength(0) * 16 / 2
 
 
             ' A map narrower than the display is padded so the demo fills the screen. Delta is the
@@ -178,11 +173,11 @@ Public Module GeneralOperations
 
                 Next
 
-                ' Demo AI: the hero accelerates at 1.2 toward TempX. Within 10 px it picks a new
+                ' Demo AI: the hero accelerates at 1.2 toward DemoTargetX. Within 10 px it picks a new
                 ' target in 112..911, because Next(0, 800) excludes 800.
-                If (UserCharacter.MapX < TempX) Then UserCharacter.AccX = 1.2
-                If (UserCharacter.MapX > TempX) Then UserCharacter.AccX = -1.2
-                If (Math.Abs(UserCharacter.MapX - TempX) < 10) Then TempX = RandomNumberGenerator.Next(0, 800) + 112
+                If (UserCharacter.MapX < DemoTargetX) Then UserCharacter.AccX = 1.2
+                If (UserCharacter.MapX > DemoTargetX) Then UserCharacter.AccX = -1.2
+                If (Math.Abs(UserCharacter.MapX - DemoTargetX) < 10) Then DemoTargetX = RandomNumberGenerator.Next(0, 800) + 112
 
                 ' Next(0, 1000) > 990 is true for 991..999, so a standing demo hero jumps with a
                 ' 9-in-1000 chance each frame.
@@ -240,37 +235,37 @@ Public Module GeneralOperations
 
                 Display.FillRect(MX, 100, 300, 210, Geometry.Color.FromArgb(128, 0, 0, 0))
 
-                FontSurf22.Color = Geometry.Color.White
+                SmallFontSurf.Color = Geometry.Color.White
 
                 ' Controls is a row counter: 20 px per row, starting at y = 110.
                 Controls = 0
-                FontSurf22.DrawText(MX + 10, Controls * 20 + 110, "Press [1] to start an advanture")
+                SmallFontSurf.DrawText(MX + 10, Controls * 20 + 110, "Press [1] to start an advanture")
                 Controls += 1
-                FontSurf22.DrawText(MX + 10, Controls * 20 + 110, "Press [2] or [enter] to select a map to play")
+                SmallFontSurf.DrawText(MX + 10, Controls * 20 + 110, "Press [2] or [enter] to select a map to play")
                 Controls += 1
-                FontSurf22.DrawText(MX + 10, Controls * 20 + 110, "Press [ESC] to exit")
+                SmallFontSurf.DrawText(MX + 10, Controls * 20 + 110, "Press [ESC] to exit")
                 Controls += 1
                 Controls += 1
-                FontSurf22.DrawText(MX + 10, Controls * 20 + 110, "Player controls")
+                SmallFontSurf.DrawText(MX + 10, Controls * 20 + 110, "Player controls")
                 Controls += 1
-                FontSurf22.DrawText(MX + 10, Controls * 20 + 110, "Use arrow keys to move your character")
+                SmallFontSurf.DrawText(MX + 10, Controls * 20 + 110, "Use arrow keys to move your character")
                 Controls += 1
-                FontSurf22.DrawText(MX + 10, Controls * 20 + 110, "Use [1] to select dynamite as a weapon")
+                SmallFontSurf.DrawText(MX + 10, Controls * 20 + 110, "Use [1] to select dynamite as a weapon")
                 Controls += 1
-                FontSurf22.DrawText(MX + 10, Controls * 20 + 110, "Use [2] to select bouncing bombs as a weapon")
+                SmallFontSurf.DrawText(MX + 10, Controls * 20 + 110, "Use [2] to select bouncing bombs as a weapon")
 
                 Controls += 1
-                FontSurf22.DrawText(MX + 10, Controls * 20 + 110, "Use [space] use the weapon")
+                SmallFontSurf.DrawText(MX + 10, Controls * 20 + 110, "Use [space] use the weapon")
                 Controls += 1
 
                 Display.FillRect(MX + 370, 100, 400, 450, Geometry.Color.FromArgb(128, 0, 0, 0))
 
                 Controls = 0
-                FontSurf22.DrawText(MX + 380, Controls * 20 + 110, "Available Maps:")
+                SmallFontSurf.DrawText(MX + 380, Controls * 20 + 110, "Available Maps:")
                 Controls += 1
                 Controls += 1
                 For Each M In Maps
-                    FontSurf22.DrawText(MX + 380, Controls * 20 + 110, M)
+                    SmallFontSurf.DrawText(MX + 380, Controls * 20 + 110, M)
                     Controls += 1
                 Next
 
@@ -427,7 +422,6 @@ Public Module GeneralOperations
     ''' Lists already filled by LoadMap are kept; only missing ones are created.
     ''' </summary>
     Public Function RenderingSub() As String
-        Dim Alpha As Double = 0
         Dim DisplayWidth As Integer
         Dim DisplayHeight As Integer
         Dim SpaceBarPressed As Boolean = False '' this variable to avoid firing continuously
