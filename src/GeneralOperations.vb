@@ -173,8 +173,8 @@ Public Module GeneralOperations
 
                 Next
 
-                ' Demo AI: the hero accelerates at 1.2 toward DemoTargetX. Within 10 px it picks a new
-                ' target in 112..911, because Next(0, 800) excludes 800.
+                ' Demo AI: the hero accelerates at 1.2 toward DemoTargetX. Within 10 px it picks a
+                ' new target in 112..911, because Next(0, 800) excludes 800.
                 If (UserCharacter.MapX < DemoTargetX) Then UserCharacter.AccX = 1.2
                 If (UserCharacter.MapX > DemoTargetX) Then UserCharacter.AccX = -1.2
                 If (Math.Abs(UserCharacter.MapX - DemoTargetX) < 10) Then DemoTargetX = RandomNumberGenerator.Next(0, 800) + 112
