@@ -1030,6 +1030,8 @@ Public Module GeneralOperations
 
                     ' Loads into the same hero and list objects the editor is drawing.
                     Map.LoadMap(S.FileName, UserCharacter, EnemyList, BoxList)
+                    MapActualWidth = Map.GameMap.GetLength(0) * 16
+                    MapActualHeight = Map.GameMap.GetLength(1) * 16
                 End If
             End If
 

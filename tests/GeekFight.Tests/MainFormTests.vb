@@ -161,4 +161,33 @@ Public Class MainFormTests
         Assert.True(UserCharacter.IsRendered)
         Assert.Equal(19 * 16 + 32.0F, UserCharacter.MapY)
     End Sub
+
+    ''' <summary>
+    ''' Job 13's W: a map wider than the editor's first one loads, and with the cursor moved to its
+    ''' right end the view reaches that end.
+    ''' </summary>
+    <Fact>
+    Public Sub EditorLoadsAWiderMapAndItsViewReachesTheRightEnd()
+        Game.Start()
+        Game.NewMap(60, 5)
+        Dim FileName As String = IO.Path.Combine(IO.Path.GetTempPath(), "wide" & Environment.TickCount & ".map")
+        Map.SaveMap(FileName, UserCharacter, EnemyList, BoxList)
+        Map.CreateEmptyMap(40, 20)
+        Keyboard.Keys(KeyCode.W) = True
+        Game.InTurn(Sub()
+                        Dim Open As Form = Game.Dialog()
+                        For Each C As Control In Open.Controls
+                            If TypeOf C Is ComboBox AndAlso CType(C, ComboBox).DropDownStyle = ComboBoxStyle.DropDown Then C.Text = FileName
+                        Next
+                        Open.AcceptButton.PerformClick()
+                    End Sub,
+                    Sub()
+                        Keyboard.Keys(KeyCode.LShift) = True
+                        Keyboard.Keys(KeyCode.Right) = True
+                    End Sub,
+                    AddressOf Game.CloseWindows)
+        RenderingMapSub()
+        Assert.Equal(60, Map.GameMap.GetLength(0))
+        Assert.Equal(60 * 16, Map.ViewX2)
+    End Sub
 End Class
